@@ -1,0 +1,220 @@
+Imports System.IO
+Imports System.Drawing.Printing
+
+Partial Public Class Venta
+    Inherits System.Windows.Forms.Form
+
+    Dim elboton, elbotonCAT, LaCateg, Tickettx, cobradoTexo
+
+    Friend WithEvents DataGridViewventa As DataGridView
+    Friend WithEvents TextBoxtkbus As TextBox
+    Friend WithEvents Labelpanel As Label
+    Friend WithEvents FlowLayoutPanelBEBIDAS As FlowLayoutPanel
+    Friend WithEvents Cant As DataGridViewTextBoxColumn
+    Friend WithEvents Producto As DataGridViewTextBoxColumn
+    Friend WithEvents Precio As DataGridViewTextBoxColumn
+    Friend WithEvents Total As DataGridViewTextBoxColumn
+    Friend WithEvents Ticket As DataGridViewTextBoxColumn
+
+    Private Sub Button19_Click(sender As Object, e As EventArgs)
+        ' Each keypad digit is appended to the trimmed ticket number text.
+        TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & 8
+    End Sub
+
+    Private Sub Button18_Click(sender As Object, e As EventArgs)
+        TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & 9
+    End Sub
+
+    Private Sub Button21_Click(sender As Object, e As EventArgs)
+        TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & 0
+    End Sub
+
+    Private Sub Button22_Click(sender As Object, e As EventArgs)
+        TextBoxtkbus.Text = CStr("")
+    End Sub
+
+    Private Sub Imprimirsincobrartodo_PrintPage(sender As Object, e As PrintPageEventArgs)
+
+        Dim salir, teco As Object
+        Dim ticko As String
+        Dim txo_teco As String
+        Dim txo_salir As String
+
+        ' Every line is drawn at this same x, the left margin.
+        Dim size = 1.0! 'tamaño de la linea a imprimir
+        Dim fontt As Font
+        fontt = New Font("Arial", 8, FontStyle.Bold) 'tipo de letra que se va a imprimir
+        Dim lin As Single = 10  'espaciado que se le da las lineas
+
+        ' When bEvento is 1 a different logo is drawn and the address starts at 90 instead of 65.
+        If bEvento = 1 Then
+            e.Graphics.DrawImage(My.Resources.feria2, 5, 5, 150, 75)
+            lin = lin + 80
+        Else
+            e.Graphics.DrawImage(My.Resources.calrirelletras, 5, 5, 150, 75)
+            lin = lin + 55
+        End If
+        'imprimo el texto
+        e.Graphics.DrawString("Calle Ejemplo, 1", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("00000 Ciudad", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("Telef. 900000000", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 30
+
+        Dim bus As Object
+        Dim tickett As String = Convert.ToString(Tickettx)
+
+        'imprimo el texto
+        If bEvento = 1 Then
+            ' The ticket number is zero-filled to 10 digits, e.g. 42 prints as Ticket-0000000042.
+            e.Graphics.DrawString("Ticket-" & tickett.PadLeft(10, "0"c), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+            lin = lin + 20
+        Else
+            e.Graphics.DrawString("Ticket-" & tickett.PadLeft(10, "0"c), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+            lin = lin + 20
+        End If
+        'imprimo el texto
+        e.Graphics.DrawString("Cant Producto            Precio     Total", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+
+        Dim tetal As Double
+
+        For Each i As DataGridViewRow In DataGridViewventa.Rows
+            bus = i.Cells("cant").Value
+            ' The loop runs 4 - length times, padding quantity to a 4-character column; values
+            ' longer than 3 get no padding.
+            Dim iii As Integer = Len(Trim(i.Cells("cant").Value))
+            iii = 3 - iii
+            For ii = 0 To iii
+                bus = bus & " "
+            Next
+
+            salir = i.Cells("producto").Value
+            ' Pads the product name to 21 characters; names over 20 are not padded or cut, so the
+            ' columns after them shift right.
+            Dim blu As Integer = Len(Trim(i.Cells("Producto").Value))
+            blu = (20 - blu)
+            For u = 0 To blu
+                salir = salir & " "
+            Next
+
+            teco = i.Cells("precio").Value
+            ' Left-pads the price to 5 characters so prices line up on the right.
+            Dim ti As Integer = Len(i.Cells("precio").Value)
+            ti = (4 - ti)
+            For t = 0 To ti
+                teco = " " & teco
+            Next
+
+            ticko = Format(i.Cells("total").Value, "0.00")
+            ' Left-pads the two-decimal line total to 9 characters, e.g. "2.50" gets 5 spaces.
+            Dim [to] As Integer = Len(Format(i.Cells("total").Value, "0.00"))
+            [to] = (8 - [to])
+            For tt = 0 To [to]
+                ticko = " " & ticko
+            Next
+
+            ' Adds the two-decimal text of each line total, so the sum matches the amounts as
+            ' printed.
+            tetal = tetal + ticko
+            salir = bus & salir & teco & ticko
+
+            'Imprimiendo todos los elementos
+            e.Graphics.DrawString(salir, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+            salir = ""
+            lin = lin + 15
+        Next
+
+        ' Prices include 10 % VAT, so the base is total / 1.1; e.g. a total of 11.00 gives base
+        ' 10.00.
+        txo_teco = Format(tetal / 1.1, "0.00")
+        ' VAT is taken from the already rounded base text, e.g. base 10.00 gives IVA 1.00.
+        txo_salir = Format(txo_teco * 0.1, "0.00")
+
+        lin = lin + 15
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("TOTAL          " & CStr(tetal) & " €", New Font("courier new", 14, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("Base " & txo_teco & "      %IVA 10       IVA " & txo_salir, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString(cobradoTexo, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 30
+        e.Graphics.DrawString(Date.Now, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+
+        e.Graphics.DrawString("    ¡ Gracias por su visita !", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 30
+        e.Graphics.DrawString("         EDUCA TU TALENTO", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+        e.Graphics.DrawString("          CIF: B00000000", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        lin = lin + 15
+
+        ' The whole ticket fits on one page.
+        e.HasMorePages = False
+        tetal = 0  'reinicio la variable total a cero
+        txo_teco = CStr(0)
+        txo_salir = CStr(0)
+    End Sub
+
+    Private Sub Abrir_Cajon_PrintPage(sender As Object, e As PrintPageEventArgs)
+
+    End Sub
+
+    Private Sub ButtonAbircj_Click(sender As Object, e As EventArgs)
+        Dim CajonDinero As New System.Drawing.Printing.PrintDocument
+        ' The handler draws nothing, so the page sent to the printer is blank.
+        AddHandler CajonDinero.PrintPage, AddressOf Abrir_Cajon_PrintPage
+        CajonDinero.Print()
+    End Sub
+
+    Private Sub Buttoncafes_Click(sender As Object, e As EventArgs)
+
+        ' Removes the buttons of the previous category before building this one.
+        FlowLayoutPanelBEBIDAS.Controls.Clear()
+        Labelpanel.Text = "Cafes e infusiones"
+        LaCateg = 7
+        For k = 0 To cuantasImagenes
+            ' Only entries in category 7 whose column 5 is "1" get a button.
+            If miArrayimagenes(k, 4) = LaCateg And miArrayimagenes(k, 5) = "1" Then
+                Dim boton As New Button
+                boton.TextAlign = ContentAlignment.BottomLeft
+                Dim tela As New Font("Segoe UI", 6)
+                boton.Font = tela
+                boton.ForeColor = Color.Black
+                boton.Text = miArrayimagenes(k, 2)
+                boton.Name = miArrayimagenes(k, 0)
+                boton.BackColor = Color.Transparent
+                boton.Size = New System.Drawing.Size(95, 95)
+                boton.FlatStyle = FlatStyle.Standard
+                boton.BackgroundImageLayout = ImageLayout.Zoom
+                ' These are overwritten on each match, so they end up holding the last matching
+                ' entry.
+                elboton = miArrayimagenes(k, 0)
+                elbotonCAT = miArrayimagenes(k, 4)
+                boton.TabIndex = miArrayimagenes(k, 3)
+                AddHandler boton.Click, AddressOf ButtonPanelbebidas_Click
+
+                Dim imgBytes As Byte() = miArrayimagenes(k, 1)
+                Dim ms As New MemoryStream(imgBytes)
+                Dim img As Image = Image.FromStream(ms)
+                ' 90x90 thumbnail so the picture fits inside the 95x95 button.
+                boton.BackgroundImage = img.GetThumbnailImage(90, 90, Nothing, System.IntPtr.Zero)
+                FlowLayoutPanelBEBIDAS.Controls.Add(boton)
+            End If
+        Next
+    End Sub
+
+    Private Sub ButtonSalir_Click(sender As Object, e As EventArgs)
+        MenuB.Show()
+        ' Hiding keeps this form and its sale grid alive for when it is shown again.
+        Me.Hide()
+    End Sub
+End Class
