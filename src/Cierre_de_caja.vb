@@ -5,7 +5,7 @@ Partial Public Class Cierre
 
 #Region "Botón  Salir"
 
-    Private Sub Buttoncrsalir_Click(sender As Object, e As EventArgs)
+    Private Sub Buttoncrsalir_Click(sender As Object, e As EventArgs) Handles Buttoncrsalir.Click
         MenuB.Show()
         Me.Hide()
         ' After Dispose this form cannot be shown again; create a new one.

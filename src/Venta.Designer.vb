@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class Venta
     Inherits System.Windows.Forms.Form
 
@@ -1052,4 +1053,80 @@ Partial Class Venta
 
     End Sub
 
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents Buttondcoma As Button
+    Friend WithEvents Buttond0 As Button
+    Friend WithEvents Buttond9 As Button
+    Friend WithEvents Buttond8 As Button
+    Friend WithEvents Buttond7 As Button
+    Friend WithEvents Buttond6 As Button
+    Friend WithEvents Buttond5 As Button
+    Friend WithEvents Buttond4 As Button
+    Friend WithEvents Buttond3 As Button
+    Friend WithEvents Buttond2 As Button
+    Friend WithEvents Buttond1 As Button
+    Friend WithEvents Button1 As Button
+    Friend WithEvents Labeldev As Label
+    Friend WithEvents Labelent As Label
+    Friend WithEvents Buttonliment As Button
+    Friend WithEvents Buttonlimp As Button
+    Friend WithEvents Buttontarjeta As Button
+    Friend WithEvents Buttonefectivo As Button
+    Friend WithEvents Labelvevento As Label
+    Friend WithEvents ButtonSalir As Button
+    Friend WithEvents Labelver As Label
+    Friend WithEvents CheckBox2 As CheckBox
+    Friend WithEvents ButtonImprimir As Button
+    Friend WithEvents Buttonpend As Button
+    Friend WithEvents ButtonAbircj As Button
+    Friend WithEvents Label2 As Label
+    Friend WithEvents ButtonFact As Button
+    Friend WithEvents CheckBoxunoportk As CheckBox
+    Friend WithEvents CheckBoximptk As CheckBox
+    Friend WithEvents ButtonLimpGrid As Button
+    Friend WithEvents Buttonmenos As Button
+    Friend WithEvents PictureBoxsel1 As PictureBox
+    Friend WithEvents idproducto As DataGridViewTextBoxColumn
+    Friend WithEvents TZID As DataGridViewTextBoxColumn
+    Friend WithEvents Panel3 As Panel
+    Friend WithEvents ButtonSalidaP As Button
+    Friend WithEvents ButtonRetirada As Button
+    Friend WithEvents ButtonPanelVaso As Button
+    Friend WithEvents ButtonPanelSalado As Button
+    Friend WithEvents ButtonPanelCombinados As Button
+    Friend WithEvents ButtonPanelDulce As Button
+    Friend WithEvents ButtonPanelHelados As Button
+    Friend WithEvents Buttoncafes As Button
+    Friend WithEvents ButtonPanelbebidas As Button
+    Friend WithEvents Panel4 As Panel
+    Friend WithEvents CheckBoxSoloPend As CheckBox
+    Friend WithEvents Button21 As Button
+    Friend WithEvents ButtonRecuperar As Button
+    Friend WithEvents Button18 As Button
+    Friend WithEvents Button19 As Button
+    Friend WithEvents Button20 As Button
+    Friend WithEvents Button15 As Button
+    Friend WithEvents Button16 As Button
+    Friend WithEvents Button17 As Button
+    Friend WithEvents Button14 As Button
+    Friend WithEvents Button13 As Button
+    Friend WithEvents Button12 As Button
+    Friend WithEvents ButtonLimpTk As Button
+    Friend WithEvents Label4 As Label
+    Friend WithEvents Panel5 As Panel
+    Friend WithEvents Labeltra As Label
+    Friend WithEvents ButtonPaneltra As Button
+    Friend WithEvents Panel6 As Panel
+    Friend WithEvents ButtonImpSalida As Button
+    Friend WithEvents Imprimirsincobrartodo As System.Drawing.Printing.PrintDocument
+    Friend WithEvents imprimirCobradoUnoPorTicket As System.Drawing.Printing.PrintDocument
+    Friend WithEvents ImprimirCobradoTodo As System.Drawing.Printing.PrintDocument
+    Friend WithEvents ImprimirFactura As System.Drawing.Printing.PrintDocument
+    Friend WithEvents Abrir_cajon As System.Drawing.Printing.PrintDocument
+    Friend WithEvents FlowLayouttrabajadores As FlowLayoutPanel
+    Friend WithEvents PrintSalidaAlmacen As System.Drawing.Printing.PrintDocument
+    Friend WithEvents PrintValeVaso As System.Drawing.Printing.PrintDocument
+    Friend WithEvents Printcomida As System.Drawing.Printing.PrintDocument
+    Friend WithEvents Printsincomida As System.Drawing.Printing.PrintDocument
+    Friend WithEvents Labelestadoticket As Label
 End Class

@@ -217,4 +217,35 @@ Partial Public Class Venta
         ' Hiding keeps this form and its sale grid alive for when it is shown again.
         Me.Hide()
     End Sub
+    ''' <summary>
+    ''' Botón de un producto del panel: el Name del botón es el IDProducto. Si el producto ya está en
+    ''' una fila sin ticket suma 1 a su cantidad; si no, añade una fila nueva.
+    ''' </summary>
+    Private Sub ButtonPanelbebidas_Click(sender As Object, e As EventArgs)
+        Dim idprod = sender.Name
+        For Each fila As DataGridViewRow In DataGridViewventa.Rows
+            If fila.Cells("idproducto").Value = idprod And fila.Cells("Ticket").Value Is Nothing Then
+                fila.Cells("Cant").Value = fila.Cells("Cant").Value + 1
+                fila.Cells("Total").Value = fila.Cells("Cant").Value * fila.Cells("Precio").Value
+                ActualizarTotal()
+                Exit Sub
+            End If
+        Next
+        For k = 0 To cuantasImagenes - 1
+            If miArrayimagenes(k, 0) = idprod Then
+                DataGridViewventa.Rows.Add(1, miArrayimagenes(k, 2), miArrayimagenes(k, 3), miArrayimagenes(k, 3), miArrayimagenes(k, 0), Nothing, Nothing, miArrayimagenes(k, 4))
+                Exit For
+            End If
+        Next
+        ActualizarTotal()
+    End Sub
+
+    ' TextBoxtotal muestra la suma de la columna Total de la venta.
+    Private Sub ActualizarTotal()
+        Dim suma As Double
+        For Each fila As DataGridViewRow In DataGridViewventa.Rows
+            suma = suma + fila.Cells("Total").Value
+        Next
+        TextBoxtotal.Text = Format(suma, "0.00")
+    End Sub
 End Class

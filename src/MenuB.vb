@@ -1,0 +1,17 @@
+Public Class MenuB
+
+    ' Venta y Cierre vuelven a mostrar este menú con su botón Salir.
+    Private Sub Buttonventa_Click(sender As Object, e As EventArgs) Handles Buttonventa.Click
+        Venta.Show()
+        Me.Hide()
+    End Sub
+
+    Private Sub Buttoncierre_Click(sender As Object, e As EventArgs) Handles Buttoncierre.Click
+        Cierre.Show()
+        Me.Hide()
+    End Sub
+
+    Private Sub Buttonsalir_Click(sender As Object, e As EventArgs) Handles Buttonsalir.Click
+        Application.Exit()
+    End Sub
+End Class

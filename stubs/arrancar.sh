@@ -1,0 +1,19 @@
+#!/bin/sh
+# Arranca el programa sobre los sustitutos de stubs/: la impresora CUPS-PDF (impresora.sh) y SQL
+# Server sustituido por SQLite (SqlClient.vb), con los datos de ejemplo (ejemplo.sql) en la carpeta
+# KIOSKO_DATA (por defecto datos/). Sin pantalla ($DISPLAY vacío) lo arranca dentro de xvfb-run.
+set -e
+cd "$(dirname "$0")/.."
+sh stubs/impresora.sh
+export KIOSKO_DATA="${KIOSKO_DATA:-$PWD/datos}"
+mkdir -p "$KIOSKO_DATA"
+for catalogo in Calrireleventos Calrirel2; do
+    [ -f "$KIOSKO_DATA/$catalogo.db" ] || cat src/Calrirel.sql stubs/ejemplo.sql | sqlite3 "$KIOSKO_DATA/$catalogo.db"
+done
+dotnet build src
+export LANG=es_ES.UTF-8
+if [ -n "$DISPLAY" ]; then
+    exec mono src/bin/Debug/net48/KioskoCalrirel.exe
+else
+    exec xvfb-run -a -s "-screen 0 1600x1000x24" mono src/bin/Debug/net48/KioskoCalrirel.exe
+fi

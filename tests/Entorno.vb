@@ -1,0 +1,141 @@
+Imports System.Collections.Concurrent
+Imports System.Reflection
+Imports System.Runtime.ExceptionServices
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Hilo único de los formularios (las instancias por defecto de My.Forms son de cada hilo) y un
+''' reloj que contesta los MsgBox e InputBox modales con las respuestas puestas en cola.
+''' </summary>
+Friend Module Interfaz
+    Public ReadOnly Dialogos As New List(Of String)
+    Public ReadOnly Respuestas As New Queue(Of Object)
+    Private ReadOnly Cola As New BlockingCollection(Of Action)
+
+    Sub New()
+        Dim hilo As New Thread(AddressOf Bucle) With {.IsBackground = True}
+        hilo.SetApartmentState(ApartmentState.STA)
+        hilo.Start()
+    End Sub
+
+    Private Sub Bucle()
+        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler reloj.Tick, AddressOf Contestar
+        reloj.Start()
+        For Each accion In Cola.GetConsumingEnumerable()
+            accion()
+        Next
+    End Sub
+
+    ' Sin respuesta en cola, el diálogo se cierra con OK.
+    Private Sub Contestar(sender As Object, e As EventArgs)
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Modal OrElse f.DialogResult <> DialogResult.None Then Continue For
+            Dim texto = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+            Dialogos.Add(If(texto, f.Text))
+            Dim respuesta = If(Respuestas.Count > 0, Respuestas.Dequeue(), DialogResult.OK)
+            If TypeOf respuesta Is String Then
+                CajaDeTexto(f).Text = respuesta
+                respuesta = DialogResult.OK
+            End If
+            f.DialogResult = respuesta
+        Next
+    End Sub
+
+    Private Function CajaDeTexto(padre As Control) As TextBox
+        For Each c As Control In padre.Controls
+            If TypeOf c Is TextBox Then Return c
+            Dim dentro = CajaDeTexto(c)
+            If dentro IsNot Nothing Then Return dentro
+        Next
+        Return Nothing
+    End Function
+
+    Public Sub EnHiloUI(accion As Action)
+        Dim fallo As ExceptionDispatchInfo = Nothing
+        Using hecho As New ManualResetEventSlim()
+            Cola.Add(Sub()
+                         Try
+                             accion()
+                             Application.DoEvents()
+                         Catch ex As Exception
+                             fallo = ExceptionDispatchInfo.Capture(ex)
+                         Finally
+                             hecho.Set()
+                         End Try
+                     End Sub)
+            hecho.Wait()
+        End Using
+        fallo?.Throw()
+    End Sub
+
+    Public Sub Pulsar(boton As Button)
+        boton.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Public ReadOnly Property Formularios As Kiosko_Calrirel.My.MyProject.MyForms
+        Get
+            Return Kiosko_Calrirel.My.MyProject.Forms
+        End Get
+    End Property
+End Module
+
+''' <summary>
+''' Cada prueba tiene su carpeta KIOSKO_DATA con los dos catálogos recién creados desde
+''' Calrirel.sql y los datos de ejemplo, y empieza sin formularios abiertos.
+''' </summary>
+Public MustInherit Class Entorno
+    Implements IDisposable
+
+    ' Acceso_Load reescribe la cadena con la del servidor elegido: cada prueba empieza con la inicial.
+    Private Shared ReadOnly CadenaInicial As String = Kiosko_Calrirel.CadenaConexionCalrirel
+    Protected ReadOnly Carpeta As String = Path.Combine(Path.GetTempPath(), "kiosko-" & Guid.NewGuid().ToString("N"))
+
+    Protected Sub New()
+        Directory.CreateDirectory(Carpeta)
+        Dim base = AppDomain.CurrentDomain.BaseDirectory
+        Dim script = File.ReadAllText(Path.Combine(base, "Calrirel.sql")) & File.ReadAllText(Path.Combine(base, "ejemplo.sql"))
+        For Each catalogo In {"Calrireleventos", "Calrirel2"}
+            Consultar(catalogo, script)
+        Next
+        Environment.SetEnvironmentVariable("KIOSKO_DATA", Carpeta)
+        Kiosko_Calrirel.CadenaConexionCalrirel = CadenaInicial
+        Dialogos.Clear()
+        Respuestas.Clear()
+    End Sub
+
+    Protected Function Consultar(catalogo As String, sql As String) As DataTable
+        Using conexion As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(Carpeta, catalogo & ".db"))
+            Dim tabla As New DataTable
+            Using adaptador As New Mono.Data.Sqlite.SqliteDataAdapter(sql, conexion)
+                adaptador.Fill(tabla)
+            End Using
+            Return tabla
+        End Using
+    End Function
+
+    ' Arranca como el programa: Acceso_Load pregunta por la BBDD local.
+    Protected Sub Arrancar(local As DialogResult)
+        Respuestas.Enqueue(local)
+        Formularios.Acceso.Show()
+    End Sub
+
+    Protected Sub Entrar(usuario As String, pass As String)
+        Arrancar(DialogResult.Yes)
+        Formularios.Acceso.TextBoxanom.Text = usuario
+        Formularios.Acceso.TextBoxpass.Text = pass
+        Pulsar(Formularios.Acceso.Buttonentrar)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        EnHiloUI(Sub()
+                     For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                         f.Dispose()
+                     Next
+                 End Sub)
+        Directory.Delete(Carpeta, True)
+    End Sub
+End Class
