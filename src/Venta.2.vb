@@ -3,7 +3,7 @@ Imports System.Drawing.Printing
 Partial Public Class Venta
     Inherits System.Windows.Forms.Form
 
-    Dim ConexionCalrirel As SqlConnection
+    Dim ConexionCalrirel As New SqlConnection(CadenaConexionCalrirel)
 
     Dim Entregado
 
@@ -17,7 +17,7 @@ Partial Public Class Venta
     ''' Prints the deposit voucher for one reusable cup. It reads nothing from the grid, and the
     ''' whole voucher is drawn on a single page.
     ''' </summary>
-    Private Sub PrintValeVaso_PrintPage(sender As Object, e As PrintPageEventArgs)
+    Private Sub PrintValeVaso_PrintPage(sender As Object, e As PrintPageEventArgs) Handles PrintValeVaso.PrintPage
         Dim x As Single = 1
         Dim druser As Font = New Font("Arial", 8, FontStyle.Bold)
         Dim top As Single = 10
@@ -98,7 +98,7 @@ Partial Public Class Venta
     ''' Prints the simplified invoice for rows with CATID = 2 only. Other rows are left out of both
     ''' the lines and the total.
     ''' </summary>
-    Private Sub Printcomida_PrintPage(sender As Object, e As PrintPageEventArgs)
+    Private Sub Printcomida_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Printcomida.PrintPage
         Dim x As Single = 1
         Dim druser As Font = New Font("Arial", 8, FontStyle.Bold)
         Dim top As Single = 10
@@ -250,7 +250,7 @@ Partial Public Class Venta
     ''' Same layout as Printcomida_PrintPage, but it prints every grid row whatever its CATID, and
     ''' it has no validity-date line.
     ''' </summary>
-    Private Sub Printsincomida_PrintPage(sender As Object, e As PrintPageEventArgs)
+    Private Sub Printsincomida_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Printsincomida.PrintPage
         Dim x As Single = 1
         Dim druser As Font = New Font("Arial", 8, FontStyle.Bold)
         Dim top As Single = 10
@@ -383,7 +383,7 @@ Partial Public Class Venta
     ''' Cancels the sold ticket shown in the grid. It sets TZEstado = 1 on its trazas rows and
     ''' stores the reason given.
     ''' </summary>
-    Private Sub Button1_Click(sender As Object, e As EventArgs)
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
         Dim Ticketcobrado = "0"
         ' When several rows carry a nonzero ticket, the last one in grid order is the one
@@ -438,7 +438,7 @@ Partial Public Class Venta
     ''' Each press adds 1 to the cash handed over. Entregado starts as Nothing, and Nothing + 1
     ''' gives 1.
     ''' </summary>
-    Private Sub Buttonm1_Click(sender As Object, e As EventArgs)
+    Private Sub Buttonm1_Click(sender As Object, e As EventArgs) Handles Buttonm1.Click
         Entregado = Entregado + 1
         TextBoxent.Text = Entregado
         ' TextBoxtotal must hold a number here, because this handler has no Try. A negative change
@@ -450,7 +450,7 @@ Partial Public Class Venta
     ''' Recomputes the change after every keypad digit or typed edit. An empty box shows a change of
     ''' 0.
     ''' </summary>
-    Private Sub TextBoxEntregado_TextChanged(sender As Object, e As EventArgs)
+    Private Sub TextBoxEntregado_TextChanged(sender As Object, e As EventArgs) Handles TextBoxEntregado.TextChanged
 
         Try
             If TextBoxEntregado.Text = "" Then
@@ -471,24 +471,24 @@ Partial Public Class Venta
         End Try
 
     End Sub
-    Private Sub Buttond1_Click(sender As Object, e As EventArgs)
+    Private Sub Buttond1_Click(sender As Object, e As EventArgs) Handles Buttond1.Click
         ' Appending a digit fires TextBoxEntregado_TextChanged, which updates the change straight
         ' away.
         TextBoxEntregado.Text = TextBoxEntregado.Text & "1"
     End Sub
-    Private Sub Buttond2_Click(sender As Object, e As EventArgs)
+    Private Sub Buttond2_Click(sender As Object, e As EventArgs) Handles Buttond2.Click
         TextBoxEntregado.Text = TextBoxEntregado.Text & "2"
     End Sub
-    Private Sub Buttond3_Click(sender As Object, e As EventArgs)
+    Private Sub Buttond3_Click(sender As Object, e As EventArgs) Handles Buttond3.Click
         TextBoxEntregado.Text = TextBoxEntregado.Text & "3"
     End Sub
-    Private Sub Buttond4_Click(sender As Object, e As EventArgs)
+    Private Sub Buttond4_Click(sender As Object, e As EventArgs) Handles Buttond4.Click
         TextBoxEntregado.Text = TextBoxEntregado.Text & "4"
     End Sub
-    Private Sub Buttond5_Click(sender As Object, e As EventArgs)
+    Private Sub Buttond5_Click(sender As Object, e As EventArgs) Handles Buttond5.Click
         TextBoxEntregado.Text = TextBoxEntregado.Text & "5"
     End Sub
-    Private Sub Buttond6_Click(sender As Object, e As EventArgs)
+    Private Sub Buttond6_Click(sender As Object, e As EventArgs) Handles Buttond6.Click
         TextBoxEntregado.Text = TextBoxEntregado.Text & "6"
     End Sub
 

@@ -10,6 +10,7 @@ Partial Class Venta
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Venta))
         Me.Panel1 = New System.Windows.Forms.Panel()
         Me.Buttondcoma = New System.Windows.Forms.Button()
+        Me.Buttonm1 = New System.Windows.Forms.Button()
         Me.Buttond0 = New System.Windows.Forms.Button()
         Me.Buttond9 = New System.Windows.Forms.Button()
         Me.Buttond8 = New System.Windows.Forms.Button()
@@ -110,6 +111,7 @@ Partial Class Venta
         'Panel1
         '
         Me.Panel1.Controls.Add(Me.Labelestadoticket)
+        Me.Panel1.Controls.Add(Me.Buttonm1)
         Me.Panel1.Controls.Add(Me.Buttondcoma)
         Me.Panel1.Controls.Add(Me.Buttond0)
         Me.Panel1.Controls.Add(Me.Labelvevento)
@@ -163,6 +165,17 @@ Partial Class Venta
         Me.Buttondcoma.Text = ","
         Me.Buttondcoma.UseVisualStyleBackColor = True
         Me.Buttondcoma.Visible = False
+        '
+        'Buttonm1
+        '
+        Me.Buttonm1.Font = New System.Drawing.Font("Courgette", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Buttonm1.Location = New System.Drawing.Point(427, 537)
+        Me.Buttonm1.Name = "Buttonm1"
+        Me.Buttonm1.Size = New System.Drawing.Size(27, 36)
+        Me.Buttonm1.TabIndex = 47
+        Me.Buttonm1.Text = "+1"
+        Me.Buttonm1.UseVisualStyleBackColor = True
+        Me.Buttonm1.Visible = False
         '
         'Buttond0
         '
@@ -1129,4 +1142,5 @@ Partial Class Venta
     Friend WithEvents Printcomida As System.Drawing.Printing.PrintDocument
     Friend WithEvents Printsincomida As System.Drawing.Printing.PrintDocument
     Friend WithEvents Labelestadoticket As Label
+    Friend WithEvents Buttonm1 As Button
 End Class

@@ -16,24 +16,29 @@ Partial Public Class Venta
     Friend WithEvents Total As DataGridViewTextBoxColumn
     Friend WithEvents Ticket As DataGridViewTextBoxColumn
 
-    Private Sub Button19_Click(sender As Object, e As EventArgs)
+    Private Sub Button19_Click(sender As Object, e As EventArgs) Handles Button19.Click
         ' Each keypad digit is appended to the trimmed ticket number text.
         TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & 8
     End Sub
 
-    Private Sub Button18_Click(sender As Object, e As EventArgs)
+    Private Sub Button18_Click(sender As Object, e As EventArgs) Handles Button18.Click
         TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & 9
     End Sub
 
-    Private Sub Button21_Click(sender As Object, e As EventArgs)
+    Private Sub Button21_Click(sender As Object, e As EventArgs) Handles Button21.Click
         TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & 0
     End Sub
 
-    Private Sub Button22_Click(sender As Object, e As EventArgs)
+    Private Sub ButtonDigitoTicket_Click(sender As Object, e As EventArgs) Handles Button12.Click, Button13.Click, Button14.Click, Button17.Click, Button16.Click, Button15.Click, Button20.Click
+        ' The button's text is its digit (1 to 7).
+        TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & sender.Text
+    End Sub
+
+    Private Sub Button22_Click(sender As Object, e As EventArgs) Handles ButtonLimpTk.Click
         TextBoxtkbus.Text = CStr("")
     End Sub
 
-    Private Sub Imprimirsincobrartodo_PrintPage(sender As Object, e As PrintPageEventArgs)
+    Private Sub Imprimirsincobrartodo_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Imprimirsincobrartodo.PrintPage
 
         Dim salir, teco As Object
         Dim ticko As String
@@ -168,21 +173,33 @@ Partial Public Class Venta
 
     End Sub
 
-    Private Sub ButtonAbircj_Click(sender As Object, e As EventArgs)
+    Private Sub ButtonAbircj_Click(sender As Object, e As EventArgs) Handles ButtonAbircj.Click
         Dim CajonDinero As New System.Drawing.Printing.PrintDocument
         ' The handler draws nothing, so the page sent to the printer is blank.
         AddHandler CajonDinero.PrintPage, AddressOf Abrir_Cajon_PrintPage
         CajonDinero.Print()
     End Sub
 
-    Private Sub Buttoncafes_Click(sender As Object, e As EventArgs)
+    Private Sub Buttoncafes_Click(sender As Object, e As EventArgs) Handles Buttoncafes.Click
 
         ' Removes the buttons of the previous category before building this one.
         FlowLayoutPanelBEBIDAS.Controls.Clear()
         Labelpanel.Text = "Cafes e infusiones"
         LaCateg = 7
+        MostrarProductos()
+    End Sub
+
+    Private Sub ButtonPanelSalado_Click(sender As Object, e As EventArgs) Handles ButtonPanelSalado.Click
+        FlowLayoutPanelBEBIDAS.Controls.Clear()
+        Labelpanel.Text = "Salado"
+        LaCateg = 2
+        MostrarProductos()
+    End Sub
+
+    ' A button with the picture and name of each product of category LaCateg.
+    Private Sub MostrarProductos()
         For k = 0 To cuantasImagenes
-            ' Only entries in category 7 whose column 5 is "1" get a button.
+            ' Only entries in category LaCateg whose column 5 is "1" get a button.
             If miArrayimagenes(k, 4) = LaCateg And miArrayimagenes(k, 5) = "1" Then
                 Dim boton As New Button
                 boton.TextAlign = ContentAlignment.BottomLeft
@@ -212,7 +229,7 @@ Partial Public Class Venta
         Next
     End Sub
 
-    Private Sub ButtonSalir_Click(sender As Object, e As EventArgs)
+    Private Sub ButtonSalir_Click(sender As Object, e As EventArgs) Handles ButtonSalir.Click
         MenuB.Show()
         ' Hiding keeps this form and its sale grid alive for when it is shown again.
         Me.Hide()
@@ -247,5 +264,43 @@ Partial Public Class Venta
             suma = suma + fila.Cells("Total").Value
         Next
         TextBoxtotal.Text = Format(suma, "0.00")
+    End Sub
+    ''' <summary>
+    ''' Loads the trazas rows of the ticket typed in TextBoxtkbus into the emptied grid; only the
+    ''' standing ones (TZEstado = 0) while "Recuperar solo pendientes" is ticked.
+    ''' </summary>
+    Private Sub ButtonRecuperar_Click(sender As Object, e As EventArgs) Handles ButtonRecuperar.Click
+        If Trim(TextBoxtkbus.Text) = "" Then
+            MsgBox("Escribe el número de ticket", vbCritical)
+            Exit Sub
+        End If
+        Dim CommandTicket As New SqlCommand("select t.TZCantidad, p.Nombre, t.TZPrecio, t.TZTotal, t.TZIDProducto, t.TZTicket, t.TZID, p.IDCategoria
+            from trazas t inner join productos p on p.IDProducto = t.TZIDProducto
+            where t.TZTicket = @ticket and t.TZEstado <= @estado order by t.TZID", ConexionCalrirel)
+        CommandTicket.Parameters.AddWithValue("@ticket", Trim(TextBoxtkbus.Text))
+        CommandTicket.Parameters.AddWithValue("@estado", If(CheckBoxSoloPend.Checked, 0, 1))
+        Dim DataTableTicket As New DataTable
+        Try
+            Dim DataAdapterTicket As New SqlDataAdapter(CommandTicket)
+            DataAdapterTicket.Fill(DataTableTicket)
+        Catch ex As Exception
+            MsgBox("No se ha podido recuperar el ticket" & vbLf & ex.Message, vbCritical)
+            Exit Sub
+        End Try
+        If DataTableTicket.Rows.Count = 0 Then
+            MsgBox("No hay líneas que recuperar del ticket " & Trim(TextBoxtkbus.Text), vbCritical)
+            Exit Sub
+        End If
+        DataGridViewventa.Rows.Clear()
+        For Each traza As DataRow In DataTableTicket.Rows
+            DataGridViewventa.Rows.Add(traza("TZCantidad"), traza("Nombre"), traza("TZPrecio"), traza("TZTotal"), traza("TZIDProducto"), traza("TZTicket"), traza("TZID"), traza("IDCategoria"))
+        Next
+        ActualizarTotal()
+        Tickettx = DataTableTicket.Rows(0)("TZTicket")
+    End Sub
+
+    Private Sub ButtonLimpGrid_Click(sender As Object, e As EventArgs) Handles ButtonLimpGrid.Click
+        DataGridViewventa.Rows.Clear()
+        TextBoxtotal.Text = "0"
     End Sub
 End Class
