@@ -492,4 +492,82 @@ Partial Public Class Venta
         TextBoxEntregado.Text = TextBoxEntregado.Text & "6"
     End Sub
 
+    ''' <summary>
+    ''' Shows the cash controls, with the cash handed over empty.
+    ''' </summary>
+    Private Sub Buttonefectivo_Click(sender As Object, e As EventArgs) Handles Buttonefectivo.Click
+        ControlesEfectivo(True)
+        TextBoxEntregado.Text = ""
+    End Sub
+    Private Sub ControlesEfectivo(visibles As Boolean)
+        For Each control As Control In {Labelent, TextBoxEntregado, TextBoxent, Labeldev, TextBoxdev, Buttond0, Buttond1, Buttond2, Buttond3, Buttond4,
+                                         Buttond5, Buttond6, Buttond7, Buttond8, Buttond9, Buttondcoma, Buttonm1, Buttonliment, Buttonlimp}
+            control.Visible = visibles
+        Next
+    End Sub
+    Private Sub Buttonliment_Click(sender As Object, e As EventArgs) Handles Buttonliment.Click
+        TextBoxEntregado.Text = ""
+        Entregado = Nothing
+        TextBoxent.Text = ""
+    End Sub
+    Private Sub Buttonlimp_Click(sender As Object, e As EventArgs) Handles Buttonlimp.Click
+        If Cobrar("Pagado en efectivo") Then ControlesEfectivo(False)
+    End Sub
+    Private Sub Buttontarjeta_Click(sender As Object, e As EventArgs) Handles Buttontarjeta.Click
+        Cobrar("Pagado con tarjeta")
+    End Sub
+    ''' <summary>
+    ''' Charges the grid rows that have no ticket yet under the next ticket number (the largest
+    ''' TZTicket plus 1): one trazas row each, whose ticket and TZID go back into the row. While
+    ''' "Imprimir ticket" is ticked the sale is printed, and its food (CATID 2) on its own invoice.
+    ''' </summary>
+    Private Function Cobrar(pago As String) As Boolean
+        Dim filas = DataGridViewventa.Rows.Cast(Of DataGridViewRow)().Where(Function(fila) fila.Cells("Ticket").Value Is Nothing).ToList()
+        If filas.Count = 0 Then
+            MsgBox("No hay productos que cobrar", vbCritical)
+            Return False
+        End If
+        Dim ticketnuevo
+        Try
+            Dim CommandTicket As New SqlCommand("select coalesce(max(TZTicket), 0) + 1 as Siguiente from trazas", ConexionCalrirel)
+            Dim DataTableTicket As New DataTable
+            Dim DataAdapterTicket As New SqlDataAdapter(CommandTicket)
+            DataAdapterTicket.Fill(DataTableTicket)
+            ticketnuevo = DataTableTicket.Rows(0)("Siguiente")
+            For Each fila In filas
+                Dim CommandTraza As New SqlCommand("insert into trazas (TZTicket, TZIDProducto, TZCantidad, TZPrecio, TZTotal, TZIDTrabajador, TZFecha, TZEstado)
+                    values (@ticket, @idproducto, @cantidad, @precio, @total, @idtra, @fecha, 0);
+                    select max(TZID) as TZID from trazas where TZTicket = @ticket", ConexionCalrirel)
+                CommandTraza.Parameters.AddWithValue("@ticket", ticketnuevo)
+                CommandTraza.Parameters.AddWithValue("@idproducto", fila.Cells("idproducto").Value)
+                CommandTraza.Parameters.AddWithValue("@cantidad", fila.Cells("Cant").Value)
+                CommandTraza.Parameters.AddWithValue("@precio", fila.Cells("Precio").Value)
+                CommandTraza.Parameters.AddWithValue("@total", fila.Cells("Total").Value)
+                CommandTraza.Parameters.AddWithValue("@idtra", accidtra)
+                CommandTraza.Parameters.AddWithValue("@fecha", Date.Now)
+                Dim DataTableTraza As New DataTable
+                Dim DataAdapterTraza As New SqlDataAdapter(CommandTraza)
+                DataAdapterTraza.Fill(DataTableTraza)
+                fila.Cells("Ticket").Value = ticketnuevo
+                fila.Cells("TZID").Value = DataTableTraza.Rows(0)("TZID")
+            Next
+        Catch ex As Exception
+            MsgBox("No se ha podido cobrar el ticket" & vbLf & ex.Message, vbCritical)
+            Return False
+        End Try
+
+        Tickettx = ticketnuevo
+        cobradoTexo = pago
+        If CheckBoximptk.Checked Then
+            Printsincomida.Print()
+            If DataGridViewventa.Rows.Cast(Of DataGridViewRow)().Any(Function(fila) fila.Cells("CATID").Value = 2) Then
+                Printcomida.Print()
+            End If
+        End If
+        Return True
+    End Function
+    Private Sub ButtonImprimir_Click(sender As Object, e As EventArgs) Handles ButtonImprimir.Click
+        Imprimirsincobrartodo.Print()
+    End Sub
+
 End Class

@@ -1,8 +1,3 @@
-Imports System.Collections.Concurrent
-Imports System.Reflection
-Imports System.Runtime.ExceptionServices
-Imports System.Threading
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
@@ -117,6 +112,28 @@ Public MustInherit Class Entorno
         End Using
     End Function
 
+    ' Textos de los PDF que la impresora sustituta (cola cups-pdf) deja en $HOME/PDF desde 'desde'.
+    Protected Function Impresos(desde As Date, cuantos As Integer) As List(Of String)
+        Dim carpeta = New DirectoryInfo(Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF"))
+        For intento = 1 To 240
+            Dim nuevos = If(carpeta.Exists, carpeta.GetFiles("*.pdf").Where(Function(f) f.LastWriteTime >= desde).ToList(), New List(Of FileInfo))
+            If nuevos.Count >= cuantos Then
+                Thread.Sleep(500)
+                Return nuevos.Select(Function(f) PdfATexto(f.FullName)).ToList()
+            End If
+            Thread.Sleep(250)
+        Next
+        Throw New TimeoutException("La impresora sustituta no ha dejado " & cuantos & " PDF en " & carpeta.FullName)
+    End Function
+
+    Private Function PdfATexto(archivo As String) As String
+        Using pdftotext = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & archivo & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8})
+            Dim texto = pdftotext.StandardOutput.ReadToEnd()
+            pdftotext.WaitForExit()
+            Return texto
+        End Using
+    End Function
+
     ' Arranca como el programa: Acceso_Load pregunta por la BBDD local.
     Protected Sub Arrancar(local As DialogResult)
         Respuestas.Enqueue(local)
@@ -129,6 +146,16 @@ Public MustInherit Class Entorno
         Formularios.Acceso.TextBoxpass.Text = pass
         Pulsar(Formularios.Acceso.Buttonentrar)
     End Sub
+
+    Protected Function AbrirVenta() As Kiosko_Calrirel.Venta
+        Entrar("camarero", "1234")
+        Pulsar(Formularios.MenuB.Buttonventa)
+        Return Formularios.Venta
+    End Function
+
+    Protected Function Columna(venta As Kiosko_Calrirel.Venta, nombre As String) As Object()
+        Return venta.DataGridViewventa.Rows.Cast(Of DataGridViewRow)().Select(Function(f) f.Cells(nombre).Value).ToArray()
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         EnHiloUI(Sub()

@@ -1,18 +1,8 @@
 Public Class VentaTests
     Inherits Entorno
 
-    Private Function AbrirVenta() As Kiosko_Calrirel.Venta
-        Entrar("camarero", "1234")
-        Pulsar(Formularios.MenuB.Buttonventa)
-        Return Formularios.Venta
-    End Function
-
     Private Function Productos(venta As Kiosko_Calrirel.Venta) As String()
         Return venta.FlowLayoutPanelBEBIDAS.Controls.Cast(Of Control)().Select(Function(b) b.Name).ToArray()
-    End Function
-
-    Private Function Columna(venta As Kiosko_Calrirel.Venta, nombre As String) As Object()
-        Return venta.DataGridViewventa.Rows.Cast(Of DataGridViewRow)().Select(Function(f) f.Cells(nombre).Value).ToArray()
     End Function
 
     <Fact>
