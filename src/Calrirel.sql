@@ -1,6 +1,6 @@
--- Tablas que lee y escribe el programa (catálogos Calrireleventos y Calrirel2).
--- En SQL Server las columnas INTEGER PRIMARY KEY se declaran IDENTITY(1,1): es el número propio de
--- cada fila, que la base de datos asigna al insertar.
+-- Tables the program reads and writes (catalogs Calrireleventos and Calrirel2).
+-- On SQL Server declare the INTEGER PRIMARY KEY columns IDENTITY(1,1): the row's own number, which
+-- the database assigns on insert.
 
 CREATE TABLE Trabajadores (
     IDTrabajador INTEGER PRIMARY KEY,
@@ -30,7 +30,7 @@ CREATE TABLE productos (
     Imagen IMAGE
 );
 
--- TZEstado: 0 vigente, 1 cancelado (TZMotivo guarda el motivo).
+-- TZEstado: 0 standing, 1 cancelled (TZMotivo holds the reason).
 CREATE TABLE trazas (
     TZID INTEGER PRIMARY KEY,
     TZTicket INT NOT NULL,

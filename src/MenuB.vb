@@ -1,6 +1,6 @@
 Public Class MenuB
 
-    ' Venta y Cierre vuelven a mostrar este menú con su botón Salir.
+    ' Venta and Cierre show this menu again with their Salir button.
     Private Sub Buttonventa_Click(sender As Object, e As EventArgs) Handles Buttonventa.Click
         Venta.Show()
         Me.Hide()

@@ -235,8 +235,8 @@ Partial Public Class Venta
         Me.Hide()
     End Sub
     ''' <summary>
-    ''' Botón de un producto del panel: el Name del botón es el IDProducto. Si el producto ya está en
-    ''' una fila sin ticket suma 1 a su cantidad; si no, añade una fila nueva.
+    ''' A product button of the panel, whose Name is the IDProducto. A product already on a row
+    ''' without a ticket gets 1 more in Cant; any other gets a new row.
     ''' </summary>
     Private Sub ButtonPanelbebidas_Click(sender As Object, e As EventArgs)
         Dim idprod = sender.Name
@@ -257,7 +257,7 @@ Partial Public Class Venta
         ActualizarTotal()
     End Sub
 
-    ' TextBoxtotal muestra la suma de la columna Total de la venta.
+    ' TextBoxtotal shows the sum of the grid's Total column.
     Private Sub ActualizarTotal()
         Dim suma As Double
         For Each fila As DataGridViewRow In DataGridViewventa.Rows

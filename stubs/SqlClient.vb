@@ -1,9 +1,9 @@
-' SUSTITUTO (stand-in) de SQL Server para este equipo: no es el cliente de SQL Server.
-' Se compila con el programa (KioskoCalrirel.vbproj) y ocupa el lugar de System.Data.SqlClient con
-' solo los miembros que el programa llama. El trabajo lo hace SQLite (Mono.Data.Sqlite): cada
-' catálogo ("initial catalog=" de la cadena de conexión) es un archivo <catálogo>.db en la carpeta
-' que indica la variable de entorno KIOSKO_DATA, o en la carpeta actual si no existe. Nunca se
-' contacta la dirección de la cadena. Si falta el archivo, Open falla como con un servidor caído.
+' STAND-IN for SQL Server on this machine: not the SQL Server client.
+' Compiled with the program (KioskoCalrirel.vbproj), it takes the place of System.Data.SqlClient with
+' only the members the program calls. SQLite does the work (Mono.Data.Sqlite): each catalog
+' ("initial catalog=" of the connection string) is a file <catalog>.db in the folder named by the
+' environment variable KIOSKO_DATA, or the current folder when it is unset. The address in the
+' connection string is never contacted. A missing file fails to open, as an unreachable server does.
 Namespace Global.System.Data.SqlClient
 
     Public Class SqlConnection
@@ -70,7 +70,7 @@ Namespace Global.System.Data.SqlClient
             Comando = selectCommand
         End Sub
 
-        ' Como SqlDataAdapter: abre la conexión si está cerrada y la vuelve a cerrar al acabar.
+        ' As SqlDataAdapter does: opens a closed connection and closes it again afterwards.
         Public Function Fill(dataTable As DataTable) As Integer
             Dim conexion = Comando.Conexion
             Dim estabaAbierta = conexion.State = ConnectionState.Open

@@ -1,7 +1,7 @@
 #!/bin/sh
-# Arranca el programa sobre los sustitutos de stubs/: la impresora CUPS-PDF (impresora.sh) y SQL
-# Server sustituido por SQLite (SqlClient.vb), con los datos de ejemplo (ejemplo.sql) en la carpeta
-# KIOSKO_DATA (por defecto datos/). Sin pantalla ($DISPLAY vacío) lo arranca dentro de xvfb-run.
+# Starts the program on the stand-ins of stubs/: the CUPS-PDF printer (impresora.sh) and SQLite in
+# place of SQL Server (SqlClient.vb), with the example data (ejemplo.sql) in the folder KIOSKO_DATA
+# (datos/ by default). With no display ($DISPLAY empty) it runs inside xvfb-run.
 set -e
 cd "$(dirname "$0")/.."
 sh stubs/impresora.sh

@@ -1,6 +1,6 @@
--- DATOS DE EJEMPLO para el sustituto de SQL Server (SQLite): un trabajador, productos en uso de las
--- categorías 7 (cafés e infusiones) y 2 (salado) y uno que no está en uso. Las imágenes son un PNG
--- blanco de relleno. Se cargan después de src/Calrirel.sql.
+-- EXAMPLE DATA for the SQL Server stand-in (SQLite): one worker, in-use products of categories 7
+-- (coffees and infusions) and 2 (food, SALADO) and one product not in use. The pictures are a blank
+-- placeholder PNG. Loaded after src/Calrirel.sql.
 INSERT INTO Trabajadores (IDTrabajador, Trabajador, Nivel, Activo, Telefono, Email, Usuario, Pass)
 VALUES (1, 'Camarero de ejemplo', 1, 1, '900000000', 'camarero@example.com', 'camarero', '1234');
 

@@ -1,9 +1,9 @@
 #!/bin/sh
-# SUSTITUTO (stand-in) de la impresora de tickets y su cajón: no es la impresora real.
-# Arranca el CUPS de Debian y deja como impresora predeterminada la cola "Ticket" de cups-pdf:
-# cada PrintDocument.Print() del programa acaba como un PDF en $HOME/PDF.
-# Necesita los paquetes cups y printer-driver-cups-pdf, y ejecutarse como root. Arráncalo antes que
-# el programa: Mono lee la lista de impresoras una sola vez.
+# STAND-IN for the receipt printer and its cash drawer: not the real printer.
+# Starts Debian's CUPS and makes the cups-pdf queue "Ticket" the default printer: every
+# PrintDocument.Print() of the program lands as a PDF in $HOME/PDF.
+# Needs the packages cups and printer-driver-cups-pdf, run as root. Start it before the program:
+# Mono lists the printers only once.
 set -e
 if ! lpstat -r | grep -q "is running"; then
     /usr/sbin/cupsd

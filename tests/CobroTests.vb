@@ -131,4 +131,11 @@ Public Class CobroTests
         EnHiloUI(Sub() Pulsar(AbrirVenta().ButtonAbircj))
         Assert.Equal("", Impresos(desde, 1).Single().Trim())
     End Sub
+
+    <Fact>
+    Public Sub El_vale_del_vaso_se_imprime_con_su_documento()
+        Dim desde = Date.Now
+        EnHiloUI(Sub() AbrirVenta().PrintValeVaso.Print())
+        Assert.Contains("1 Vaso reciclable 50cc", Impresos(desde, 1).Single())
+    End Sub
 End Class

@@ -1,8 +1,8 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Hilo único de los formularios (las instancias por defecto de My.Forms son de cada hilo) y un
-''' reloj que contesta los MsgBox e InputBox modales con las respuestas puestas en cola.
+''' One thread for the forms (My.Forms default instances belong to a thread) and a timer that
+''' answers the modal MsgBox and InputBox with the queued answers, recording their texts.
 ''' </summary>
 Friend Module Interfaz
     Public ReadOnly Dialogos As New List(Of String)
@@ -24,7 +24,7 @@ Friend Module Interfaz
         Next
     End Sub
 
-    ' Sin respuesta en cola, el diálogo se cierra con OK.
+    ' With no answer queued, the dialog closes with OK.
     Private Sub Contestar(sender As Object, e As EventArgs)
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Modal OrElse f.DialogResult <> DialogResult.None Then Continue For
@@ -79,13 +79,13 @@ Friend Module Interfaz
 End Module
 
 ''' <summary>
-''' Cada prueba tiene su carpeta KIOSKO_DATA con los dos catálogos recién creados desde
-''' Calrirel.sql y los datos de ejemplo, y empieza sin formularios abiertos.
+''' Each test has its own KIOSKO_DATA folder with both catalogs made afresh from Calrirel.sql and the
+''' example data, and starts with no form open.
 ''' </summary>
 Public MustInherit Class Entorno
     Implements IDisposable
 
-    ' Acceso_Load reescribe la cadena con la del servidor elegido: cada prueba empieza con la inicial.
+    ' Acceso_Load rewrites the string to the server it chose: each test starts from the first one.
     Private Shared ReadOnly CadenaInicial As String = Kiosko_Calrirel.CadenaConexionCalrirel
     Protected ReadOnly Carpeta As String = Path.Combine(Path.GetTempPath(), "kiosko-" & Guid.NewGuid().ToString("N"))
 
@@ -112,7 +112,7 @@ Public MustInherit Class Entorno
         End Using
     End Function
 
-    ' Textos de los PDF que la impresora sustituta (cola cups-pdf) deja en $HOME/PDF desde 'desde'.
+    ' Texts of the PDFs that the printer stand-in (cups-pdf queue) leaves in $HOME/PDF since 'desde'.
     Protected Function Impresos(desde As Date, cuantos As Integer) As List(Of String)
         Dim carpeta = New DirectoryInfo(Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF"))
         For intento = 1 To 240
@@ -134,7 +134,7 @@ Public MustInherit Class Entorno
         End Using
     End Function
 
-    ' Arranca como el programa: Acceso_Load pregunta por la BBDD local.
+    ' Starts as the program does: Acceso_Load asks about the local database.
     Protected Sub Arrancar(local As DialogResult)
         Respuestas.Enqueue(local)
         Formularios.Acceso.Show()
