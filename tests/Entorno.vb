@@ -114,7 +114,7 @@ Public MustInherit Class Entorno
 
     ' Texts of the PDFs that the printer stand-in (cups-pdf queue) leaves in $HOME/PDF since 'desde'.
     Protected Function Impresos(desde As Date, cuantos As Integer) As List(Of String)
-        Dim carpeta = New DirectoryInfo(Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF"))
+        Dim carpeta = New DirectoryInfo(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF"))
         For intento = 1 To 240
             Dim nuevos = If(carpeta.Exists, carpeta.GetFiles("*.pdf").Where(Function(f) f.LastWriteTime >= desde).ToList(), New List(Of FileInfo))
             If nuevos.Count >= cuantos Then
