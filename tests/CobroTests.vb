@@ -3,13 +3,6 @@ Public Class CobroTests
 
     Private Const Traza As String = "insert into trazas (TZTicket, TZIDProducto, TZCantidad, TZPrecio, TZTotal, TZIDTrabajador, TZFecha, TZEstado) values "
 
-    Private Sub Añadir(venta As Kiosko_Calrirel.Venta, panel As Button, ParamArray productos() As String)
-        Pulsar(panel)
-        For Each producto In productos
-            Pulsar(venta.FlowLayoutPanelBEBIDAS.Controls(producto))
-        Next
-    End Sub
-
     <Fact>
     Public Sub Efectivo_calcula_lo_que_hay_que_devolver()
         EnHiloUI(Sub()

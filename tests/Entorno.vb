@@ -153,6 +153,14 @@ Public MustInherit Class Entorno
         Return Formularios.Venta
     End Function
 
+    ' Opens a product panel and clicks the products whose IDProducto is given.
+    Protected Sub Añadir(venta As Kiosko_Calrirel.Venta, panel As Button, ParamArray productos() As String)
+        Pulsar(panel)
+        For Each producto In productos
+            Pulsar(venta.FlowLayoutPanelBEBIDAS.Controls(producto))
+        Next
+    End Sub
+
     Protected Function Columna(venta As Kiosko_Calrirel.Venta, nombre As String) As Object()
         Return venta.DataGridViewventa.Rows.Cast(Of DataGridViewRow)().Select(Function(f) f.Cells(nombre).Value).ToArray()
     End Function
