@@ -497,7 +497,7 @@ Partial Public Class Venta
     ''' </summary>
     Private Sub Buttonefectivo_Click(sender As Object, e As EventArgs) Handles Buttonefectivo.Click
         ControlesEfectivo(True)
-        TextBoxEntregado.Text = ""
+        Buttonliment_Click(sender, e)
     End Sub
     Private Sub ControlesEfectivo(visibles As Boolean)
         For Each control As Control In {Labelent, TextBoxEntregado, TextBoxent, Labeldev, TextBoxdev, Buttond0, Buttond1, Buttond2, Buttond3, Buttond4,
@@ -509,6 +509,7 @@ Partial Public Class Venta
         TextBoxEntregado.Text = ""
         Entregado = Nothing
         TextBoxent.Text = ""
+        TextBoxdev.Text = "0"
     End Sub
     Private Sub Buttonlimp_Click(sender As Object, e As EventArgs) Handles Buttonlimp.Click
         If Cobrar("Pagado en efectivo") Then ControlesEfectivo(False)

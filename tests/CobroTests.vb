@@ -24,6 +24,8 @@ Public Class CobroTests
                      Pulsar(venta.Buttonm1)
                      Assert.Equal("2", venta.TextBoxent.Text)
                      Assert.Equal("0,80", venta.TextBoxdev.Text)
+                     Pulsar(venta.Buttonliment)
+                     Assert.Equal("0", venta.TextBoxdev.Text)
                  End Sub)
     End Sub
 
@@ -37,6 +39,7 @@ Public Class CobroTests
                      Assert.Contains("No hay productos que cobrar", Dialogos)
                      Añadir(venta, venta.Buttoncafes, "1", "1", "2")
                      Pulsar(venta.Buttonefectivo)
+                     Pulsar(venta.Buttonm1)
                      Pulsar(venta.Buttonlimp)
                      Assert.False(venta.Buttonlimp.Visible)
                      Assert.Equal({42, 42}, Columna(venta, "Ticket").Select(Function(t) CInt(t)))
@@ -56,6 +59,10 @@ Public Class CobroTests
                      Dim venta = Formularios.Venta
                      venta.CheckBoximptk.Checked = False
                      Añadir(venta, venta.Buttoncafes, "3")
+                     Pulsar(venta.Buttonefectivo)
+                     Assert.Equal("", venta.TextBoxent.Text)
+                     Pulsar(venta.Buttonm1)
+                     Assert.Equal("1", venta.TextBoxent.Text)
                      Pulsar(venta.Buttontarjeta)
                      Assert.Equal({42, 42, 43}, Columna(venta, "Ticket").Select(Function(t) CInt(t)))
                  End Sub)
