@@ -20,10 +20,7 @@ Public Class AccesoTests
     <Fact>
     Public Sub Contestar_No_usa_la_otra_base_de_datos()
         EnHiloUI(Sub()
-                     Arrancar(DialogResult.No)
-                     Formularios.Acceso.TextBoxanom.Text = "camarero"
-                     Formularios.Acceso.TextBoxpass.Text = "1234"
-                     Pulsar(Formularios.Acceso.Buttonentrar)
+                     Entrar("camarero", "1234", DialogResult.No)
                  End Sub)
         Assert.Equal(1, Consultar("Calrirel2", "select * from ControlAcceso").Rows.Count)
         Assert.Equal(0, Consultar("Calrireleventos", "select * from ControlAcceso").Rows.Count)

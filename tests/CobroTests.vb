@@ -1,8 +1,6 @@
 Public Class CobroTests
     Inherits Entorno
 
-    Private Const Traza As String = "insert into trazas (TZTicket, TZIDProducto, TZCantidad, TZPrecio, TZTotal, TZIDTrabajador, TZFecha, TZEstado) values "
-
     <Fact>
     Public Sub Efectivo_calcula_lo_que_hay_que_devolver()
         EnHiloUI(Sub()

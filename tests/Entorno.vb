@@ -87,6 +87,7 @@ Public MustInherit Class Entorno
 
     ' Acceso_Load rewrites the string to the server it chose: each test starts from the first one.
     Private Shared ReadOnly CadenaInicial As String = Kiosko_Calrirel.CadenaConexionCalrirel
+    Protected Const Traza As String = "insert into trazas (TZTicket, TZIDProducto, TZCantidad, TZPrecio, TZTotal, TZIDTrabajador, TZFecha, TZEstado) values "
     Protected ReadOnly Carpeta As String = Path.Combine(Path.GetTempPath(), "kiosko-" & Guid.NewGuid().ToString("N"))
 
     Protected Sub New()
@@ -140,8 +141,8 @@ Public MustInherit Class Entorno
         Formularios.Acceso.Show()
     End Sub
 
-    Protected Sub Entrar(usuario As String, pass As String)
-        Arrancar(DialogResult.Yes)
+    Protected Sub Entrar(usuario As String, pass As String, Optional local As DialogResult = DialogResult.Yes)
+        Arrancar(local)
         Formularios.Acceso.TextBoxanom.Text = usuario
         Formularios.Acceso.TextBoxpass.Text = pass
         Pulsar(Formularios.Acceso.Buttonentrar)

@@ -49,8 +49,7 @@ Public Class VentaTests
 
     <Fact>
     Public Sub Recuperar_carga_el_ticket_y_solo_las_lineas_pendientes_si_se_pide()
-        Consultar("Calrireleventos", "insert into trazas (TZTicket, TZIDProducto, TZCantidad, TZPrecio, TZTotal, TZIDTrabajador, TZFecha, TZEstado) values
-            (7, 4, 2, 3.5, 7, 1, '2026-01-01 10:00:00', 0), (7, 1, 1, 1.2, 1.2, 1, '2026-01-01 10:00:00', 1), (8, 5, 1, 2.2, 2.2, 1, '2026-01-01 10:00:00', 0)")
+        Consultar("Calrireleventos", Traza & "(7, 4, 2, 3.5, 7, 1, '2026-01-01 10:00:00', 0), (7, 1, 1, 1.2, 1.2, 1, '2026-01-01 10:00:00', 1), (8, 5, 1, 2.2, 2.2, 1, '2026-01-01 10:00:00', 0)")
         EnHiloUI(Sub()
                      Dim venta = AbrirVenta()
                      Añadir(venta, venta.Buttoncafes, "2")
