@@ -13,13 +13,20 @@ Public Class Acceso
         Dim msg As String = "¿Quieres conectarte a la BBDD local?"
         Dim Contestacion As MsgBoxResult = MsgBox(msg, MsgBoxStyle.YesNo)
         If Contestacion = vbYes Then
-            ConexionCalrirelweb.Open()
+            ' An unreachable server leaves the connection closed, and the check below tells so.
+            Try
+                ConexionCalrirelweb.Open()
+            Catch ex As Exception
+            End Try
             ConexionCalrirel = ConexionCalrirelweb
             CadenaConexionCalrirel = "Data Source=sqlhost.example\CALRIRELLOCAL;initial catalog=Calrireleventos;Integrated Security=true;Connection Timeout=2"
         Else
-            ConexionCalrirelLOCAL.Open()
+            Try
+                ConexionCalrirelLOCAL.Open()
+            Catch ex As Exception
+            End Try
             ConexionCalrirel = ConexionCalrirelLOCAL
-            CadenaConexionCalrirel = "Data Source=203.0.113.10,50152;User ID=sa; password=<password>;initial catalog=Calrirel2;Integrated Security=false;Connection Timeout=2"
+            CadenaConexionCalrirel = CadenaConexionCalrirelLC
         End If
 
         If ConexionCalrirel.State <> ConnectionState.Open Then
@@ -44,7 +51,7 @@ Public Class Acceso
         Dim estadoconexion As ConnectionState
         Try
             estadoconexion = ConexionCalrirel.State
-            MsgBox(estadoconexion)
+            Debug.WriteLine(estadoconexion)
 
             If ConexionCalrirel.State = ConnectionState.Open Then
                 Dim da As New SqlCommand("select [IDTrabajador] ,[Trabajador],[Nivel],[Activo],[Telefono],[Email],[Usuario],[Pass]

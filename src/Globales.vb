@@ -6,7 +6,8 @@ Module Globales
 
     ' Acceso_Load opens this string on Yes (local database) and the LC one on No.
     Public CadenaConexionCalrirel As String = "Data Source=sqlhost.example\CALRIRELLOCAL;initial catalog=Calrireleventos;Integrated Security=true;Connection Timeout=2"
-    Public CadenaConexionCalrirelLC As String = "Data Source=203.0.113.10,50152;User ID=sa; password=<password>;initial catalog=Calrirel2;Integrated Security=false;Connection Timeout=2"
+    ' The LC string holds the server's user and password, so it is read from App.config.
+    Public CadenaConexionCalrirelLC As String = System.Configuration.ConfigurationManager.ConnectionStrings("CalrirelLC").ConnectionString
 
     Public VERSIONbt As String = "1.0"
 

@@ -41,6 +41,17 @@ Public Class AccesoTests
     End Sub
 
     <Fact>
+    Public Sub Sin_base_de_datos_avisa_y_cierra_el_acceso()
+        File.Delete(Path.Combine(Carpeta, "Calrireleventos.db"))
+        EnHiloUI(Sub()
+                     Dim acceso = Formularios.Acceso
+                     Arrancar(DialogResult.Yes)
+                     Assert.True(acceso.IsDisposed)
+                 End Sub)
+        Assert.Contains("No se ha podido conectar al servidor por internet ni por lan", Dialogos)
+    End Sub
+
+    <Fact>
     Public Sub Intro_pasa_del_usuario_a_la_contraseña_y_a_Entrar()
         EnHiloUI(Sub()
                      Arrancar(DialogResult.Yes)
