@@ -183,6 +183,7 @@ Partial Public Class Venta
     Private Sub Buttoncafes_Click(sender As Object, e As EventArgs) Handles Buttoncafes.Click
 
         ' Removes the buttons of the previous category before building this one.
+        LiberarBotones()
         FlowLayoutPanelBEBIDAS.Controls.Clear()
         Labelpanel.Text = "Cafes e infusiones"
         LaCateg = 7
@@ -190,10 +191,20 @@ Partial Public Class Venta
     End Sub
 
     Private Sub ButtonPanelSalado_Click(sender As Object, e As EventArgs) Handles ButtonPanelSalado.Click
+        LiberarBotones()
         FlowLayoutPanelBEBIDAS.Controls.Clear()
         Labelpanel.Text = "Salado"
         LaCateg = 2
         MostrarProductos()
+    End Sub
+
+    ' Disposes the panel's buttons with the font and picture that MostrarProductos gave each one.
+    Private Sub LiberarBotones()
+        For Each boton As Control In FlowLayoutPanelBEBIDAS.Controls.Cast(Of Control)().ToList()
+            boton.Font.Dispose()
+            boton.BackgroundImage.Dispose()
+            boton.Dispose()
+        Next
     End Sub
 
     ' A button with the picture and name of each product of category LaCateg.
@@ -224,6 +235,8 @@ Partial Public Class Venta
                 Dim img As Image = Image.FromStream(ms)
                 ' 90x90 thumbnail so the picture fits inside the 95x95 button.
                 boton.BackgroundImage = img.GetThumbnailImage(90, 90, Nothing, System.IntPtr.Zero)
+                img.Dispose()
+                ms.Dispose()
                 FlowLayoutPanelBEBIDAS.Controls.Add(boton)
             End If
         Next

@@ -13,9 +13,14 @@ Public Class VentaTests
                      Assert.Equal({"2", "1", "3"}, Productos(venta))
                      Assert.Equal("Cafe con leche", venta.FlowLayoutPanelBEBIDAS.Controls("2").Text)
                      Assert.NotNull(venta.FlowLayoutPanelBEBIDAS.Controls("2").BackgroundImage)
+                     Dim cafe = venta.FlowLayoutPanelBEBIDAS.Controls("2")
                      Pulsar(venta.ButtonPanelSalado)
                      Assert.Equal("Salado", venta.Labelpanel.Text)
                      Assert.Equal({"4", "5"}, Productos(venta))
+                     Assert.True(cafe.IsDisposed)
+                     Dim bocadillo = venta.FlowLayoutPanelBEBIDAS.Controls("4")
+                     Pulsar(venta.Buttoncafes)
+                     Assert.True(bocadillo.IsDisposed)
                  End Sub)
     End Sub
 
