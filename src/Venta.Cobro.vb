@@ -48,12 +48,12 @@ Partial Public Class Venta
         top = top + 30
         ' The ticket number is left-padded with zeros to 10 characters, so 42 prints as
         ' BE-0000000042. A number longer than 10 characters is printed whole, not cut.
-        Dim numer = Convert.ToString(Tickettx)
+        Dim numero = Convert.ToString(Tickettx)
         If bEvento = 1 Then
-            e.Graphics.DrawString("Ticket devolución BE-" & numer.PadLeft(10, "0"), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, top)
+            e.Graphics.DrawString("Ticket devolución BE-" & numero.PadLeft(10, "0"), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, top)
             top = top + 20
         Else
-            e.Graphics.DrawString("Ticket devolución BK-" & numer.PadLeft(10, "0"), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, top)
+            e.Graphics.DrawString("Ticket devolución BK-" & numero.PadLeft(10, "0"), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, top)
             top = top + 20
         End If
 
@@ -142,21 +142,21 @@ Partial Public Class Venta
         Dim precioLinea
         Dim totalLinea As String
         Dim sumatotal As Double
-        For Each row2 As DataGridViewRow In DataGridViewventa.Rows
+        For Each row As DataGridViewRow In DataGridViewventa.Rows
             ' Cells("CATID").Value is compared loosely, so the numeric 2 and the text "2" both
             ' match.
-            If row2.Cells("CATID").Value = 2 Then
-                cantLinea = row2.Cells("cant").Value
+            If row.Cells("CATID").Value = 2 Then
+                cantLinea = row.Cells("cant").Value
                 'Ajustar ancho de cantidades
-                Dim long1 = Len(Trim(row2.Cells("cant").Value))
+                Dim long1 = Len(Trim(row.Cells("cant").Value))
                 long1 = (3 - long1)
                 For i = 0 To long1
                     cantLinea = cantLinea & " "
                 Next
 
-                productoLinea = row2.Cells("producto").Value
+                productoLinea = row.Cells("producto").Value
                 'Ajustar ancho de producto
-                Dim long2 = Len(Trim(row2.Cells("Producto").Value))
+                Dim long2 = Len(Trim(row.Cells("Producto").Value))
                 long2 = (20 - long2)
                 For i = 0 To long2
                     productoLinea = productoLinea & " "
@@ -165,8 +165,8 @@ Partial Public Class Venta
                 ' Price and total get spaces in front, so they line up on the right. Quantity and
                 ' product get spaces after, so they line up on the left. The alignment only holds
                 ' in the monospaced Courier New.
-                precioLinea = row2.Cells("precio").Value
-                Dim long3 = Len(row2.Cells("precio").Value)
+                precioLinea = row.Cells("precio").Value
+                Dim long3 = Len(row.Cells("precio").Value)
                 long3 = (4 - long3)
                 'Ajustar ancho de precio
                 For i = 0 To long3
@@ -174,8 +174,8 @@ Partial Public Class Venta
                 Next
 
                 ' Total is 9 wide: "3,50" is 4 characters and gets 5 leading spaces.
-                totalLinea = (Format(row2.Cells("total").Value, "0.00"))
-                Dim long4 = Len(Format(row2.Cells("total").Value, "0.00"))
+                totalLinea = (Format(row.Cells("total").Value, "0.00"))
+                Dim long4 = Len(Format(row.Cells("total").Value, "0.00"))
                 long4 = (8 - long4)
                 'Ajustar ancho de total
                 For i = 0 To long4
@@ -294,33 +294,33 @@ Partial Public Class Venta
         Dim precioLinea
         Dim totalLinea As String
         Dim sumatotal As Double
-        For Each row2 As DataGridViewRow In DataGridViewventa.Rows
-            cantLinea = row2.Cells("cant").Value
+        For Each row As DataGridViewRow In DataGridViewventa.Rows
+            cantLinea = row.Cells("cant").Value
             'Ajustar ancho de cantidades
-            Dim long1 = Len(Trim(row2.Cells("cant").Value))
+            Dim long1 = Len(Trim(row.Cells("cant").Value))
             long1 = (3 - long1)
             For i = 0 To long1
                 cantLinea = cantLinea & " "
             Next
 
-            productoLinea = row2.Cells("producto").Value
+            productoLinea = row.Cells("producto").Value
             'Ajustar ancho de producto
-            Dim long2 = Len(Trim(row2.Cells("Producto").Value))
+            Dim long2 = Len(Trim(row.Cells("Producto").Value))
             long2 = (20 - long2)
             For i = 0 To long2
                 productoLinea = productoLinea & " "
             Next
 
-            precioLinea = row2.Cells("precio").Value
-            Dim long3 = Len(row2.Cells("precio").Value)
+            precioLinea = row.Cells("precio").Value
+            Dim long3 = Len(row.Cells("precio").Value)
             long3 = (4 - long3)
             'Ajustar ancho de precio
             For i = 0 To long3
                 precioLinea = " " & precioLinea
             Next
 
-            totalLinea = (Format(row2.Cells("total").Value, "0.00"))
-            Dim long4 = Len(Format(row2.Cells("total").Value, "0.00"))
+            totalLinea = (Format(row.Cells("total").Value, "0.00"))
+            Dim long4 = Len(Format(row.Cells("total").Value, "0.00"))
             long4 = (8 - long4)
             'Ajustar ancho de total
             For i = 0 To long4

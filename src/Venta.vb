@@ -40,13 +40,13 @@ Partial Public Class Venta
 
     Private Sub Imprimirsincobrartodo_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Imprimirsincobrartodo.PrintPage
 
-        Dim salir, teco As Object
-        Dim ticko As String
-        Dim txo_teco As String
-        Dim txo_salir As String
+        Dim productoLinea, precioLinea As Object
+        Dim totalLinea As String
+        Dim base As String
+        Dim iva As String
 
         ' Every line is drawn at this same x, the left margin.
-        Dim size = 1.0! 'tamaño de la linea a imprimir
+        Dim x = 1.0!
         Dim fontt As Font
         fontt = New Font("Arial", 8, FontStyle.Bold) 'tipo de letra que se va a imprimir
         Dim lin As Single = 10  'espaciado que se le da las lineas
@@ -60,113 +60,113 @@ Partial Public Class Venta
             lin = lin + 55
         End If
         'imprimo el texto
-        e.Graphics.DrawString("Calle Ejemplo, 1", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("Calle Ejemplo, 1", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("00000 Ciudad", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("00000 Ciudad", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("Telef. 900000000", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("Telef. 900000000", New Font("courier new", 10, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 30
 
-        Dim bus As Object
-        Dim tickett As String = Convert.ToString(Tickettx)
+        Dim cantLinea As Object
+        Dim numero As String = Convert.ToString(Tickettx)
 
         'imprimo el texto
         If bEvento = 1 Then
             ' The ticket number is zero-filled to 10 digits, e.g. 42 prints as Ticket-0000000042.
-            e.Graphics.DrawString("Ticket-" & tickett.PadLeft(10, "0"c), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+            e.Graphics.DrawString("Ticket-" & numero.PadLeft(10, "0"c), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
             lin = lin + 20
         Else
-            e.Graphics.DrawString("Ticket-" & tickett.PadLeft(10, "0"c), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+            e.Graphics.DrawString("Ticket-" & numero.PadLeft(10, "0"c), New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
             lin = lin + 20
         End If
         'imprimo el texto
-        e.Graphics.DrawString("Cant Producto            Precio     Total", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("Cant Producto            Precio     Total", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
 
-        Dim tetal As Double
+        Dim sumatotal As Double
 
-        For Each i As DataGridViewRow In DataGridViewventa.Rows
-            bus = i.Cells("cant").Value
+        For Each row As DataGridViewRow In DataGridViewventa.Rows
+            cantLinea = row.Cells("cant").Value
             ' The loop runs 4 - length times, padding quantity to a 4-character column; values
             ' longer than 3 get no padding.
-            Dim iii As Integer = Len(Trim(i.Cells("cant").Value))
-            iii = 3 - iii
-            For ii = 0 To iii
-                bus = bus & " "
+            Dim long1 As Integer = Len(Trim(row.Cells("cant").Value))
+            long1 = 3 - long1
+            For i = 0 To long1
+                cantLinea = cantLinea & " "
             Next
 
-            salir = i.Cells("producto").Value
+            productoLinea = row.Cells("producto").Value
             ' Pads the product name to 21 characters; names over 20 are not padded or cut, so the
             ' columns after them shift right.
-            Dim blu As Integer = Len(Trim(i.Cells("Producto").Value))
-            blu = (20 - blu)
-            For u = 0 To blu
-                salir = salir & " "
+            Dim long2 As Integer = Len(Trim(row.Cells("Producto").Value))
+            long2 = (20 - long2)
+            For i = 0 To long2
+                productoLinea = productoLinea & " "
             Next
 
-            teco = i.Cells("precio").Value
+            precioLinea = row.Cells("precio").Value
             ' Left-pads the price to 5 characters so prices line up on the right.
-            Dim ti As Integer = Len(i.Cells("precio").Value)
-            ti = (4 - ti)
-            For t = 0 To ti
-                teco = " " & teco
+            Dim long3 As Integer = Len(row.Cells("precio").Value)
+            long3 = (4 - long3)
+            For i = 0 To long3
+                precioLinea = " " & precioLinea
             Next
 
-            ticko = Format(i.Cells("total").Value, "0.00")
+            totalLinea = Format(row.Cells("total").Value, "0.00")
             ' Left-pads the two-decimal line total to 9 characters, e.g. "2.50" gets 5 spaces.
-            Dim [to] As Integer = Len(Format(i.Cells("total").Value, "0.00"))
-            [to] = (8 - [to])
-            For tt = 0 To [to]
-                ticko = " " & ticko
+            Dim long4 As Integer = Len(Format(row.Cells("total").Value, "0.00"))
+            long4 = (8 - long4)
+            For i = 0 To long4
+                totalLinea = " " & totalLinea
             Next
 
             ' Adds the two-decimal text of each line total, so the sum matches the amounts as
             ' printed.
-            tetal = tetal + ticko
-            salir = bus & salir & teco & ticko
+            sumatotal = sumatotal + totalLinea
+            productoLinea = cantLinea & productoLinea & precioLinea & totalLinea
 
             'Imprimiendo todos los elementos
-            e.Graphics.DrawString(salir, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
-            salir = ""
+            e.Graphics.DrawString(productoLinea, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
+            productoLinea = ""
             lin = lin + 15
         Next
 
         ' Prices include 10 % VAT, so the base is total / 1.1; e.g. a total of 11.00 gives base
         ' 10.00.
-        txo_teco = Format(tetal / 1.1, "0.00")
+        base = Format(sumatotal / 1.1, "0.00")
         ' VAT is taken from the already rounded base text, e.g. base 10.00 gives IVA 1.00.
-        txo_salir = Format(txo_teco * 0.1, "0.00")
+        iva = Format(base * 0.1, "0.00")
 
         lin = lin + 15
-        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("TOTAL          " & CStr(tetal) & " €", New Font("courier new", 14, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("TOTAL          " & CStr(sumatotal) & " €", New Font("courier new", 14, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("Base " & txo_teco & "      %IVA 10       IVA " & txo_salir, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("Base " & base & "      %IVA 10       IVA " & iva, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString(cobradoTexo, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString(cobradoTexo, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 30
-        e.Graphics.DrawString(Date.Now, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString(Date.Now, New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
 
-        e.Graphics.DrawString("    ¡ Gracias por su visita !", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("    ¡ Gracias por su visita !", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 30
-        e.Graphics.DrawString("         EDUCA TU TALENTO", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("         EDUCA TU TALENTO", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("          CIF: B00000000", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), size, lin)
+        e.Graphics.DrawString("          CIF: B00000000", New Font("courier new", 9, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
 
         ' The whole ticket fits on one page.
         e.HasMorePages = False
-        tetal = 0  'reinicio la variable total a cero
-        txo_teco = CStr(0)
-        txo_salir = CStr(0)
+        sumatotal = 0  'reinicio la variable total a cero
+        base = CStr(0)
+        iva = CStr(0)
     End Sub
 
     Private Sub Abrir_Cajon_PrintPage(sender As Object, e As PrintPageEventArgs)
