@@ -38,7 +38,7 @@ Public Class Acceso
     End Sub
 
 
-    Private Sub ButtonMof_Click(sender As Object, e As EventArgs) Handles Buttonentrar.Click
+    Private Sub Buttonentrar_Click(sender As Object, e As EventArgs) Handles Buttonentrar.Click
         Application.DoEvents()
         Me.Cursor = Cursors.WaitCursor
         If TextBoxpass.Text = Nothing Then
@@ -47,7 +47,6 @@ Public Class Acceso
             Me.Cursor = Cursors.Default
             Exit Sub
         End If
-        Dim contraseña As String = TextBoxpass.Text
         Dim estadoconexion As ConnectionState
         Try
             estadoconexion = ConexionCalrirel.State
@@ -77,9 +76,9 @@ Public Class Acceso
                 End If
                 Dim da1 As New SqlCommand("INSERT INTO ControlAcceso (CAIDTrabajador,CAFecha,CAVersion) 
                         VALUES (@idtra,@fecha,@version)", ConexionCalrirel)
-                da1.Parameters.AddWithValue("@idtra", Convert.ToString(accidtra))
+                da1.Parameters.AddWithValue("@idtra", accidtra)
                 da1.Parameters.AddWithValue("@fecha", Date.Now)
-                da1.Parameters.AddWithValue("@version", Convert.ToString(VERSIONbt))
+                da1.Parameters.AddWithValue("@version", VERSIONbt)
 
                 Dim Adapter1 = New SqlDataAdapter(da1)
                 Dim DtAcceso = New DataTable()

@@ -19,7 +19,6 @@ Partial Public Class Venta
     ''' </summary>
     Private Sub PrintValeVaso_PrintPage(sender As Object, e As PrintPageEventArgs) Handles PrintValeVaso.PrintPage
         Dim x As Single = 1
-        Dim druser As Font = New Font("Arial", 8, FontStyle.Bold)
         Dim top As Single = 10
 
 
@@ -100,7 +99,6 @@ Partial Public Class Venta
     ''' </summary>
     Private Sub Printcomida_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Printcomida.PrintPage
         Dim x As Single = 1
-        Dim druser As Font = New Font("Arial", 8, FontStyle.Bold)
         Dim top As Single = 10
 
         If bEvento = 1 Then
@@ -252,7 +250,6 @@ Partial Public Class Venta
     ''' </summary>
     Private Sub Printsincomida_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Printsincomida.PrintPage
         Dim x As Single = 1
-        Dim druser As Font = New Font("Arial", 8, FontStyle.Bold)
         Dim top As Single = 10
 
         If bEvento = 1 Then

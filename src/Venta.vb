@@ -34,8 +34,8 @@ Partial Public Class Venta
         TextBoxtkbus.Text = Trim(TextBoxtkbus.Text) & sender.Text
     End Sub
 
-    Private Sub Button22_Click(sender As Object, e As EventArgs) Handles ButtonLimpTk.Click
-        TextBoxtkbus.Text = CStr("")
+    Private Sub ButtonLimpTk_Click(sender As Object, e As EventArgs) Handles ButtonLimpTk.Click
+        TextBoxtkbus.Text = ""
     End Sub
 
     Private Sub Imprimirsincobrartodo_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Imprimirsincobrartodo.PrintPage
@@ -47,8 +47,6 @@ Partial Public Class Venta
 
         ' Every line is drawn at this same x, the left margin.
         Dim x = 1.0!
-        Dim fontt As Font
-        fontt = New Font("Arial", 8, FontStyle.Bold) 'tipo de letra que se va a imprimir
         Dim lin As Single = 10  'espaciado que se le da las lineas
 
         ' When bEvento is 1 a different logo is drawn and the address starts at 90 instead of 65.
@@ -142,7 +140,7 @@ Partial Public Class Venta
         lin = lin + 15
         e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
-        e.Graphics.DrawString("TOTAL          " & CStr(sumatotal) & " €", New Font("courier new", 14, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
+        e.Graphics.DrawString("TOTAL          " & sumatotal & " €", New Font("courier new", 14, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
         e.Graphics.DrawString("------------------------------------------", New Font("courier new", 7, FontStyle.Bold), New SolidBrush(Color.Black), x, lin)
         lin = lin + 15
@@ -165,8 +163,8 @@ Partial Public Class Venta
         ' The whole ticket fits on one page.
         e.HasMorePages = False
         sumatotal = 0  'reinicio la variable total a cero
-        base = CStr(0)
-        iva = CStr(0)
+        base = "0"
+        iva = "0"
     End Sub
 
     Private Sub Abrir_Cajon_PrintPage(sender As Object, e As PrintPageEventArgs)
