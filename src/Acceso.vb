@@ -53,36 +53,36 @@ Public Class Acceso
             Debug.WriteLine(estadoconexion)
 
             If ConexionCalrirel.State = ConnectionState.Open Then
-                Dim da As New SqlCommand("select [IDTrabajador] ,[Trabajador],[Nivel],[Activo],[Telefono],[Email],[Usuario],[Pass]
+                Dim CommandTrabajador As New SqlCommand("select [IDTrabajador] ,[Trabajador],[Nivel],[Activo],[Telefono],[Email],[Usuario],[Pass]
                     FROM Trabajadores where Usuario = @usuario", ConexionCalrirel)
-                da.Parameters.AddWithValue("@usuario", Trim(TextBoxanom.Text))
+                CommandTrabajador.Parameters.AddWithValue("@usuario", Trim(TextBoxanom.Text))
 
-                Dim adapter4 = New SqlDataAdapter(da)
-                Dim dt4 = New DataTable()
-                adapter4.Fill(dt4)
-                accpass = Convert.ToString(dt4.Rows(0)("PASS"))
-                accniveltra = Convert.ToString(dt4.Rows(0)("Nivel"))
-                accnomtra = Convert.ToString(dt4.Rows(0)("Trabajador"))
-                accidtra = Convert.ToString(dt4.Rows(0)("IDTrabajador"))
-                accactvo = Convert.ToString(dt4.Rows(0)("Activo"))
-                acctelefono = Convert.ToString(dt4.Rows(0)("Telefono"))
-                accusuario = Convert.ToString(dt4.Rows(0)("Usuario"))
-                accemail = Convert.ToString(dt4.Rows(0)("Email"))
+                Dim DataAdapterTrabajador = New SqlDataAdapter(CommandTrabajador)
+                Dim DataTableTrabajador = New DataTable()
+                DataAdapterTrabajador.Fill(DataTableTrabajador)
+                accpass = Convert.ToString(DataTableTrabajador.Rows(0)("PASS"))
+                accniveltra = Convert.ToString(DataTableTrabajador.Rows(0)("Nivel"))
+                accnomtra = Convert.ToString(DataTableTrabajador.Rows(0)("Trabajador"))
+                accidtra = Convert.ToString(DataTableTrabajador.Rows(0)("IDTrabajador"))
+                accactvo = Convert.ToString(DataTableTrabajador.Rows(0)("Activo"))
+                acctelefono = Convert.ToString(DataTableTrabajador.Rows(0)("Telefono"))
+                accusuario = Convert.ToString(DataTableTrabajador.Rows(0)("Usuario"))
+                accemail = Convert.ToString(DataTableTrabajador.Rows(0)("Email"))
 
                 If TextBoxpass.Text <> Trim(accpass) Then
                     MsgBox("CONTRASEÑA INCORRECTA", MsgBoxStyle.Critical)
                     Me.Cursor = Cursors.Default
                     Exit Sub
                 End If
-                Dim da1 As New SqlCommand("INSERT INTO ControlAcceso (CAIDTrabajador,CAFecha,CAVersion) 
+                Dim CommandAcceso As New SqlCommand("INSERT INTO ControlAcceso (CAIDTrabajador,CAFecha,CAVersion) 
                         VALUES (@idtra,@fecha,@version)", ConexionCalrirel)
-                da1.Parameters.AddWithValue("@idtra", accidtra)
-                da1.Parameters.AddWithValue("@fecha", Date.Now)
-                da1.Parameters.AddWithValue("@version", VERSIONbt)
+                CommandAcceso.Parameters.AddWithValue("@idtra", accidtra)
+                CommandAcceso.Parameters.AddWithValue("@fecha", Date.Now)
+                CommandAcceso.Parameters.AddWithValue("@version", VERSIONbt)
 
-                Dim Adapter1 = New SqlDataAdapter(da1)
-                Dim DtAcceso = New DataTable()
-                Adapter1.Fill(DtAcceso)
+                Dim DataAdapterAcceso = New SqlDataAdapter(CommandAcceso)
+                Dim DataTableAcceso = New DataTable()
+                DataAdapterAcceso.Fill(DataTableAcceso)
                 Me.Hide()
 
 
@@ -99,27 +99,27 @@ Public Class Acceso
             Me.ActiveControl = TextBoxanom
             Exit Sub
         End Try
-        Dim daa As New SqlCommand("select imagen,IDProducto,Nombre,Precio,IDCategoria,EnUso,ConCombinado from productos 
+        Dim CommandProductos As New SqlCommand("select imagen,IDProducto,Nombre,Precio,IDCategoria,EnUso,ConCombinado from productos 
                 order by nombre", ConexionCalrirel)
-        Dim adapter = New SqlDataAdapter(daa)
-        Dim dt1 = New DataTable()
-        daa.CommandTimeout = 100
+        Dim DataAdapterProductos = New SqlDataAdapter(CommandProductos)
+        Dim DataTableProductos = New DataTable()
+        CommandProductos.CommandTimeout = 100
         Try
-            adapter.Fill(dt1)
+            DataAdapterProductos.Fill(DataTableProductos)
         Catch ex As Exception
             MsgBox("No se ha podido obtener los productos disponibles" & vbLf & ex.Message, MsgBoxStyle.Critical)
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
-        cuantasImagenes = dt1.Rows.Count
-        For ima As Integer = 0 To dt1.Rows.Count - 1
-            miArrayimagenes(ima, 0) = dt1.Rows(ima)("IDProducto")
-            miArrayimagenes(ima, 1) = dt1.Rows(ima)("Imagen")
-            miArrayimagenes(ima, 2) = dt1.Rows(ima)("Nombre")
-            miArrayimagenes(ima, 3) = dt1.Rows(ima)("Precio")
-            miArrayimagenes(ima, 4) = dt1.Rows(ima)("IDCategoria")
-            miArrayimagenes(ima, 5) = dt1.Rows(ima)("EnUso")
-            miArrayimagenes(ima, 6) = dt1.Rows(ima)("ConCombinado")
+        cuantasImagenes = DataTableProductos.Rows.Count
+        For ima As Integer = 0 To DataTableProductos.Rows.Count - 1
+            miArrayimagenes(ima, 0) = DataTableProductos.Rows(ima)("IDProducto")
+            miArrayimagenes(ima, 1) = DataTableProductos.Rows(ima)("Imagen")
+            miArrayimagenes(ima, 2) = DataTableProductos.Rows(ima)("Nombre")
+            miArrayimagenes(ima, 3) = DataTableProductos.Rows(ima)("Precio")
+            miArrayimagenes(ima, 4) = DataTableProductos.Rows(ima)("IDCategoria")
+            miArrayimagenes(ima, 5) = DataTableProductos.Rows(ima)("EnUso")
+            miArrayimagenes(ima, 6) = DataTableProductos.Rows(ima)("ConCombinado")
         Next
         Application.DoEvents()
         Me.Cursor = Cursors.Default
