@@ -212,8 +212,7 @@ Partial Public Class Venta
             If miArrayimagenes(k, 4) = LaCateg And miArrayimagenes(k, 5) = "1" Then
                 Dim boton As New Button
                 boton.TextAlign = ContentAlignment.BottomLeft
-                Dim tela As New Font("Segoe UI", 6)
-                boton.Font = tela
+                boton.Font = New Font("Segoe UI", 6)
                 boton.ForeColor = Color.Black
                 boton.Text = miArrayimagenes(k, 2)
                 boton.Name = miArrayimagenes(k, 0)
